@@ -1,0 +1,53 @@
+Public Class HeaderVariables
+
+    Public ALL_HTTP As String
+    Public ALL_RAW As String
+    Public APPL_MD_PATH As String
+    Public APPL_PHYSICAL_PATH As String
+    Public AUTH_TYPE As String
+    Public AUTH_USER As String
+    Public AUTH_PASSWORD As String
+    Public LOGON_USER As String
+    Public REMOTE_USER As String
+    Public CERT_COOKIE As String
+    Public CERT_FLAGS As String
+    Public CERT_ISSUER As String
+    Public CERT_KEYSIZE As String
+    Public CERT_SECRETKEYSIZE As String
+    Public CERT_SERIALNUMBER As String
+    Public CERT_SERVER_ISSUER As String
+    Public CERT_SERVER_SUBJECT As String
+    Public CERT_SUBJECT As String
+    Public CONTENT_LENGTH As String
+    Public CONTENT_TYPE As String
+    Public GATEWAY_INTERFACE As String
+    Public HTTPS As String
+    Public HTTPS_KEYSIZE As String
+    Public HTTPS_SECRETKEYSIZE As String
+    Public HTTPS_SERVER_ISSUER As String
+    Public HTTPS_SERVER_SUBJECT As String
+    Public INSTANCE_ID As String
+    Public INSTANCE_META_PATH As String
+    Public LOCAL_ADDR As String
+    Public PATH_INFO As String
+    Public PATH_TRANSLATED As String
+    Public QUERY_STRING As String
+    Public REMOTE_ADDR As String
+    Public REMOTE_HOST As String
+    Public REMOTE_PORT As String
+    Public REQUEST_METHOD As String
+    Public SCRIPT_NAME As String
+    Public SERVER_NAME As String
+    Public SERVER_PORT As String
+    Public SERVER_PORT_SECURE As String
+    Public SERVER_PROTOCOL As String
+    Public SERVER_SOFTWARE As String
+    Public URL As String
+    Public HTTP_CONNECTION As String
+    Public HTTP_ACCEPT As String
+    Public HTTP_ACCEPT_ENCODING As String
+    Public HTTP_ACCEPT_LANGUAGE As String
+    Public HTTP_HOST As String
+    Public HTTP_USER_AGENT As String
+
+End Class
