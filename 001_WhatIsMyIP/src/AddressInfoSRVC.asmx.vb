@@ -56,7 +56,7 @@ Public Class AddressInfo
         End Try
     End Function
 
-    <WebMethod()> Public Function GetInfo (ByRef vars As NameValueCollection) As String
+    Public Function GetInfo (ByRef vars As NameValueCollection) As String
 
     End Function
 
