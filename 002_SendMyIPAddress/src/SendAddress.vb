@@ -8,14 +8,14 @@ Public Class SendAddress
     End Sub
 
     Private Sub SendAddress_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Assigning the live settings object makes the bound boxes show saved values and write
+        ' edits back to it, so the Save on closing keeps them.
+        Me.SettingsBindingSource.DataSource = My.Settings
+
         ' Disable send and the email send area until address is 
         ' retrieved.
         sendButton.Enabled = False
         emailGroupBox.Enabled = False
-
-        ' Assigning the live settings object makes the bound boxes show saved values and write
-        ' edits back to it, so the Save on closing keeps them.
-        Me.SettingsBindingSource.DataSource = My.Settings
     End Sub
 
     ' When Retrieve button is clicked, call WebService to get

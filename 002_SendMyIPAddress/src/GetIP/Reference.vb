@@ -36,7 +36,7 @@ Namespace GetIP
             MyBase.New
             ' This goes through the shadowed Url setter. The base Url is still Nothing here, so
             ' the setter changes no credentials, and the check below sees the new URL.
-            Me.Url = "http://www.ipservice.example/webservices/whatismyip/addressinfo.asmx"
+            Me.Url = Global.SendMyIPAddress.My.MySettings.Default.SendMyIPAddress_GetIP_AddressInfo
             ' Default credentials are switched on automatically only for a local endpoint. The
             ' flag stays False so that moving later to a remote URL switches them off again.
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
