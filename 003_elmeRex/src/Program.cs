@@ -1,0 +1,43 @@
+using System;
+using System.DirectoryServices;
+
+namespace elmeRex
+{
+   /// <summary>
+   /// Runs one sample on the directory object named by its ADsPath: elmeRex &lt;sample&gt; &lt;ADsPath&gt;.
+   /// </summary>
+   class Program
+   {
+      public static void Main(string[] args)
+      {
+         DirectoryEntry de = args.Length < 2 ? null : new DirectoryEntry(args[1]);
+         switch (args.Length < 2 ? null : args[0])
+         {
+         case "dirsync":
+            DirSynch.DirSyncSnapShot(de);
+            break;
+         case "dirsyncchanges":
+            Console.WriteLine(DirSynch.DirSyncChanges(de));
+            break;
+         case "tombstone":
+            TombStoneSrch.deletedObjs(de);
+            break;
+         case "vlv":
+            VLVSrch.VLVDemo(de);
+            break;
+         default:
+            Console.WriteLine("usage: elmeRex <sample> <ADsPath>");
+            Console.WriteLine("samples: dirsync, dirsyncchanges, tombstone, vlv");
+            break;
+         }
+      }
+
+      /// <summary>
+      /// Returns text repeated count times.
+      /// </summary>
+      public static string Repeat(int count, string text)
+      {
+         return new System.Text.StringBuilder().Insert(0, text, count).ToString();
+      }
+   }
+}

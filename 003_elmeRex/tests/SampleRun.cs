@@ -1,0 +1,50 @@
+using System;
+using System.IO;
+using Xunit;
+
+// The samples work on directory.ldif in the current directory, which the whole process shares.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace elmeRex.Tests
+{
+   /// <summary>
+   /// A temporary working directory holding a copy of the shipped directory, where each test runs
+   /// the program as `elmeRex sample ADsPath` does and reads what it prints.
+   /// </summary>
+   public class SampleRun : IDisposable
+   {
+      public const string Domain = "DC=fabrikam,DC=com";
+      public const string Jordan = "LDAP://CN=Jordan Example,OU=tech," + Domain;
+      private readonly string previous = Environment.CurrentDirectory;
+      private readonly string folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
+
+      public SampleRun()
+      {
+         Directory.CreateDirectory(folder);
+         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "directory.ldif"), Path.Combine(folder, "directory.ldif"));
+         Environment.CurrentDirectory = folder;
+      }
+
+      public string Ldif
+      {
+         get { return File.ReadAllText("directory.ldif"); }
+         set { File.WriteAllText("directory.ldif", value); }
+      }
+
+      public string Run(params string[] args)
+      {
+         var output = new StringWriter();
+         TextWriter console = Console.Out;
+         Console.SetOut(output);
+         try { Program.Main(args); }
+         finally { Console.SetOut(console); }
+         return output.ToString();
+      }
+
+      public void Dispose()
+      {
+         Environment.CurrentDirectory = previous;
+         Directory.Delete(folder, true);
+      }
+   }
+}

@@ -1,0 +1,69 @@
+using System;
+using System.IO;
+using System.Linq;
+using Xunit;
+
+namespace elmeRex.Tests
+{
+   public class SearchSampleTests : IDisposable
+   {
+      private readonly SampleRun run = new SampleRun();
+
+      public void Dispose()
+      {
+         run.Dispose();
+      }
+
+      [Fact]
+      public void VlvShowsEmmaAndTheTwoUsersAfterHerInTech()
+      {
+         Assert.Equal(new[] {
+            "dn:CN=Emma Larsen,OU=tech,DC=fabrikam,DC=com",
+            "dn:CN=Jordan Example,OU=tech,DC=fabrikam,DC=com",
+            "dn:CN=Pat Sample,OU=tech,DC=fabrikam,DC=com", "" },
+            run.Run("vlv", "LDAP://OU=tech," + SampleRun.Domain).Split(new[] { Environment.NewLine }, StringSplitOptions.None));
+      }
+
+      [Fact]
+      public void TombstoneListsBothDeletedObjectsWithTheirParentAndDates()
+      {
+         string output = run.Run("tombstone", "LDAP://CN=Deleted Objects," + SampleRun.Domain);
+
+         Assert.Contains(@"ADsPath: LDAP://CN=Sam Rivers\0ADEL:", output);
+         Assert.Contains("LastKnownParent:\tOU=tech," + SampleRun.Domain, output);
+         Assert.Contains(@"ADsPath: LDAP://CN=Lee Hart\0ADEL:", output);
+         Assert.Contains("LastKnownParent:\tOU=sales," + SampleRun.Domain, output);
+         Assert.Equal(2, output.Split('\n').Count(l => l.StartsWith("WhenCreated (GMT):\t" + new DateTime(2023, 2, 14, 8, 15, 0)) ||
+            l.StartsWith("WhenCreated (GMT):\t" + new DateTime(2022, 11, 1, 12, 0, 0))));
+         Assert.Equal(2, output.Split('\n').Count(l => l.StartsWith("WhenCreated (EST):\t")));
+      }
+
+      [Fact]
+      public void DirSyncReportsOnlyWhatChangedSinceTheSnapshot()
+      {
+         string domain = "LDAP://" + SampleRun.Domain;
+         Assert.Throws<FileNotFoundException>(() => run.Run("dirsyncchanges", domain));
+
+         Assert.Equal("The OUs within scope for this synch. search are:\n" +
+            "\tLDAP://OU=tech," + SampleRun.Domain + "\n\tLDAP://OU=technology," + SampleRun.Domain + "\n",
+            run.Run("dirsync", domain).Replace(Environment.NewLine, "\n"));
+         Assert.Equal("False", run.Run("dirsyncchanges", domain).Trim());
+
+         run.Ldif = run.Ldif.Replace("displayName: Emma Larsen", "displayName: Emma Berg\ndescription: moved");
+         string output = run.Run("dirsyncchanges", domain);
+
+         Assert.Equal(new[] { "adsPath of created or changed object: LDAP://CN=Emma Larsen,OU=tech," + SampleRun.Domain,
+            "New or changed attributes", "displayname: Emma Berg", "description: moved", "----------", "True" },
+            output.Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries));
+         // The cookie was not saved again, so the same change shows on the next run too.
+         Assert.Equal(output, run.Run("dirsyncchanges", domain));
+      }
+
+      [Fact]
+      public void AMissingSampleNamePrintsTheUsage()
+      {
+         Assert.StartsWith("usage: elmeRex <sample> <ADsPath>", run.Run());
+         Assert.StartsWith("usage: elmeRex <sample> <ADsPath>", run.Run("unknown", "LDAP://" + SampleRun.Domain));
+      }
+   }
+}
