@@ -19,6 +19,12 @@ namespace elmeRex
          case "dirsyncchanges":
             Console.WriteLine(DirSynch.DirSyncChanges(de));
             break;
+         case "invokeget":
+            InvokeMethods.InvokeGetExp(de);
+            break;
+         case "invokeset":
+            InvokeMethods.InvokeSetExp(de);
+            break;
          case "tombstone":
             TombStoneSrch.deletedObjs(de);
             break;
@@ -27,7 +33,7 @@ namespace elmeRex
             break;
          default:
             Console.WriteLine("usage: elmeRex <sample> <ADsPath>");
-            Console.WriteLine("samples: dirsync, dirsyncchanges, tombstone, vlv");
+            Console.WriteLine("samples: dirsync, dirsyncchanges, invokeget, invokeset, tombstone, vlv");
             break;
          }
       }

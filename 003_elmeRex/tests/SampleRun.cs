@@ -31,14 +31,21 @@ namespace elmeRex.Tests
          set { File.WriteAllText("directory.ldif", value); }
       }
 
+      // What the last run printed, kept also when the sample threw.
+      public string Output { get; private set; }
+
       public string Run(params string[] args)
       {
          var output = new StringWriter();
          TextWriter console = Console.Out;
          Console.SetOut(output);
          try { Program.Main(args); }
-         finally { Console.SetOut(console); }
-         return output.ToString();
+         finally
+         {
+            Console.SetOut(console);
+            Output = output.ToString();
+         }
+         return Output;
       }
 
       public void Dispose()

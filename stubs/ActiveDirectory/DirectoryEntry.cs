@@ -61,6 +61,33 @@ namespace System.DirectoryServices
          }
       }
 
+      public object NativeObject
+      {
+         get { return new AdsUser(this); }
+      }
+
+      // ADSI names its properties and methods without regard to case.
+      private object Call(string name, BindingFlags flags, object[] args)
+      {
+         return typeof(AdsUser).InvokeMember(name, flags | BindingFlags.Public | BindingFlags.Instance | BindingFlags.IgnoreCase,
+            null, NativeObject, args);
+      }
+
+      public object Invoke(string methodName, params object[] args)
+      {
+         return Call(methodName, BindingFlags.InvokeMethod, args);
+      }
+
+      public object InvokeGet(string propertyName)
+      {
+         return Call(propertyName, BindingFlags.GetProperty, null);
+      }
+
+      public void InvokeSet(string propertyName, params object[] args)
+      {
+         Call(propertyName, BindingFlags.SetProperty, args);
+      }
+
       public void CommitChanges()
       {
          LdifDirectory directory = LdifDirectory.Load();

@@ -6,6 +6,7 @@ using System.Collections.Specialized;
 using System.Linq;
 using System.Text;
 using System.Text.RegularExpressions;
+using ActiveDs;
 
 namespace System.DirectoryServices
 {
@@ -201,8 +202,10 @@ namespace System.DirectoryServices
       {
          Path = path;
          Properties = new ResultPropertyCollection();
-         // ADSI gives the names in lower case and adds the ADsPath.
-         foreach (var attribute in attributes) Properties.Add(attribute.Key.ToLowerInvariant(), attribute.Value);
+         // ADSI gives the names in lower case, large integers as Int64, and adds the ADsPath.
+         foreach (var attribute in attributes)
+            Properties.Add(attribute.Key.ToLowerInvariant(),
+               attribute.Value.Select(v => v is LargeInteger ? ((LargeInteger)v).Value : v).ToList());
          Properties.Add("adspath", new List<object> { path });
       }
 
