@@ -1,5 +1,6 @@
 using System;
 using System.DirectoryServices;
+using System.Security.Principal;
 
 namespace elmeRex
 {
@@ -25,6 +26,21 @@ namespace elmeRex
          case "invokeset":
             InvokeMethods.InvokeSetExp(de);
             break;
+         case "readacl":
+            ADSecurity.ADSReadACLsExp(de, de.ObjectSecurity);
+            break;
+         case "readace":
+            deConfig.GetSACL(de);
+            ADSecurity.ADSReadACEsExp(de.ObjectSecurity.GetAccessRules(true, true, typeof(SecurityIdentifier)));
+            ADSecurity.ADSReadACEsExp(de.ObjectSecurity.GetAuditRules(true, true, typeof(SecurityIdentifier)));
+            break;
+         case "writeacl":
+            deConfig.GetSACL(de);
+            ADSecurity.DSWriteACLsExp(de, de.ObjectSecurity);
+            break;
+         case "writeace":
+            ADSecurity.DSWriteACEsExp(de, de.ObjectSecurity);
+            break;
          case "tombstone":
             TombStoneSrch.deletedObjs(de);
             break;
@@ -33,7 +49,7 @@ namespace elmeRex
             break;
          default:
             Console.WriteLine("usage: elmeRex <sample> <ADsPath>");
-            Console.WriteLine("samples: dirsync, dirsyncchanges, invokeget, invokeset, tombstone, vlv");
+            Console.WriteLine("samples: dirsync, dirsyncchanges, invokeget, invokeset, readacl, readace, writeacl, writeace, tombstone, vlv");
             break;
          }
       }

@@ -48,6 +48,12 @@ namespace elmeRex.Tests
          return Output;
       }
 
+      // The printed lines that hold text.
+      public static string[] Lines(string output)
+      {
+         return output.Replace("\r", "").Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
+      }
+
       public void Dispose()
       {
          Environment.CurrentDirectory = previous;

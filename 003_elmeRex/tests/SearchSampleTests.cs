@@ -20,8 +20,8 @@ namespace elmeRex.Tests
          Assert.Equal(new[] {
             "dn:CN=Emma Larsen,OU=tech,DC=fabrikam,DC=com",
             "dn:CN=Jordan Example,OU=tech,DC=fabrikam,DC=com",
-            "dn:CN=Pat Sample,OU=tech,DC=fabrikam,DC=com", "" },
-            run.Run("vlv", "LDAP://OU=tech," + SampleRun.Domain).Split(new[] { Environment.NewLine }, StringSplitOptions.None));
+            "dn:CN=Pat Sample,OU=tech,DC=fabrikam,DC=com" },
+            SampleRun.Lines(run.Run("vlv", "LDAP://OU=tech," + SampleRun.Domain)));
       }
 
       [Fact]
@@ -44,9 +44,9 @@ namespace elmeRex.Tests
          string domain = "LDAP://" + SampleRun.Domain;
          Assert.Throws<FileNotFoundException>(() => run.Run("dirsyncchanges", domain));
 
-         Assert.Equal("The OUs within scope for this synch. search are:\n" +
-            "\tLDAP://OU=tech," + SampleRun.Domain + "\n\tLDAP://OU=technology," + SampleRun.Domain + "\n",
-            run.Run("dirsync", domain).Replace(Environment.NewLine, "\n"));
+         Assert.Equal(new[] { "The OUs within scope for this synch. search are:",
+            "\tLDAP://OU=tech," + SampleRun.Domain, "\tLDAP://OU=technology," + SampleRun.Domain },
+            SampleRun.Lines(run.Run("dirsync", domain)));
          Assert.Equal("False", run.Run("dirsyncchanges", domain).Trim());
 
          run.Ldif = run.Ldif.Replace("displayName: Emma Larsen", "displayName: Emma Berg\ndescription: moved");
@@ -54,7 +54,7 @@ namespace elmeRex.Tests
 
          Assert.Equal(new[] { "adsPath of created or changed object: LDAP://CN=Emma Larsen,OU=tech," + SampleRun.Domain,
             "New or changed attributes", "displayname: Emma Berg", "description: moved", "----------", "True" },
-            output.Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries));
+            SampleRun.Lines(output));
          // The cookie was not saved again, so the same change shows on the next run too.
          Assert.Equal(output, run.Run("dirsyncchanges", domain));
       }

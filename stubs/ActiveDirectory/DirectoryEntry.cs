@@ -5,6 +5,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.InteropServices;
+using System.Security.AccessControl;
 
 namespace System.DirectoryServices
 {
@@ -18,10 +19,28 @@ namespace System.DirectoryServices
    public class DirectoryEntry
    {
       private PropertyCollection properties;
+      private ActiveDirectorySecurity security;
 
       public DirectoryEntry(string path)
       {
          Path = path;
+         Options = new DirectoryEntryConfiguration();
+      }
+
+      public DirectoryEntryConfiguration Options { get; private set; }
+
+      // The descriptor holds the parts that Options.SecurityMasks asks for when it is first read.
+      public ActiveDirectorySecurity ObjectSecurity
+      {
+         get
+         {
+            if (security == null)
+            {
+               security = new ActiveDirectorySecurity();
+               security.Load(Bind(LdifDirectory.Load()).First("nTSecurityDescriptor") ?? "", Options.Sections);
+            }
+            return security;
+         }
       }
 
       public string Path { get; set; }
@@ -93,6 +112,14 @@ namespace System.DirectoryServices
          LdifDirectory directory = LdifDirectory.Load();
          LdifEntry entry = Bind(directory);
          if (properties != null) entry.Attributes = properties.ToAttributes();
+         if (security != null)
+         {
+            // The parts this descriptor holds replace those stored; the others stay as they were.
+            var stored = new ActiveDirectorySecurity();
+            stored.Load(entry.First("nTSecurityDescriptor") ?? "", AccessControlSections.All);
+            stored.Load(security.GetSecurityDescriptorSddlForm(Options.Sections), Options.Sections);
+            entry.Attributes["nTSecurityDescriptor"] = new List<object> { stored.GetSecurityDescriptorSddlForm(AccessControlSections.All) };
+         }
          directory.Save();
       }
    }
