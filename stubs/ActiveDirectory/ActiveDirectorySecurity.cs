@@ -43,7 +43,6 @@ namespace System.DirectoryServices
    [Flags]
    public enum SecurityMasks
    {
-      None = 0,
       Owner = 1,
       Group = 2,
       Dacl = 4,

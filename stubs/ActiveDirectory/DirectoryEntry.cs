@@ -12,7 +12,6 @@ namespace System.DirectoryServices
    [Flags]
    public enum AuthenticationTypes
    {
-      None = 0,
       FastBind = 0x20
    }
 

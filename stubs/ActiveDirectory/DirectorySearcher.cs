@@ -45,7 +45,6 @@ namespace System.DirectoryServices
    [Flags]
    public enum DirectorySynchronizationOptions : long
    {
-      None = 0,
       ObjectSecurity = 0x1
    }
 

@@ -126,7 +126,6 @@ namespace System.DirectoryServices
          string text;
          if (value is LargeInteger) text = ((LargeInteger)value).Value.ToString(CultureInfo.InvariantCulture);
          else if (value is DateTime) text = ((DateTime)value).ToString(TimeFormat, CultureInfo.InvariantCulture);
-         else if (value is bool) text = (bool)value ? "TRUE" : "FALSE";
          else text = Convert.ToString(value, CultureInfo.InvariantCulture);
          if (text.Length > 0 && (text[0] == ' ' || text[0] == ':' || text[0] == '<') || text.Any(c => c < ' ' || c > '~'))
             return name + ":: " + Convert.ToBase64String(Encoding.UTF8.GetBytes(text));
