@@ -220,7 +220,7 @@ namespace System.DirectoryServices
       public void RemoveAccess(IdentityReference identity, AccessControlType type)
       {
          var sid = (SecurityIdentifier)Resolve(identity);
-         var descriptor = new RawSecurityDescriptor(GetSecurityDescriptorSddlForm(AccessControlSections.All));
+         var descriptor = new RawSecurityDescriptor(GetSecurityDescriptorSddlForm(AccessControlSections.Access));
          RawAcl acl = descriptor.DiscretionaryAcl;
          for (int i = acl.Count - 1; i >= 0; i--)
          {
@@ -229,7 +229,7 @@ namespace System.DirectoryServices
                (ace.AceQualifier == AceQualifier.AccessAllowed) == (type == AccessControlType.Allow))
                acl.RemoveAce(i);
          }
-         Load(descriptor.GetSddlForm(AccessControlSections.All), AccessControlSections.All);
+         Load(descriptor.GetSddlForm(AccessControlSections.Access), AccessControlSections.Access);
       }
 
       // With inheritance cut and kept, the inherited audit rules become explicit ones, which Mono leaves out.
