@@ -46,11 +46,12 @@ Public Class SendAddress
 
     Private Sub sendButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles sendButton.Click
         Try
-            Dim message As New System.Net.Mail.SmtpClient(smtpTextBox.Text)
-            message.Send(fromTextBox.Text, toTextBox.Text, _
-              "IP Address Information", _
-              "My IP address is: " & address & Environment.NewLine & _
-               messageTextBox.Text)
+            Using message As New System.Net.Mail.SmtpClient(smtpTextBox.Text)
+                message.Send(fromTextBox.Text, toTextBox.Text, _
+                  "IP Address Information", _
+                  "My IP address is: " & address & Environment.NewLine & _
+                   messageTextBox.Text)
+            End Using
             MessageBox.Show("Mail sent!", Me.Text)
         Catch ex As Exception
             MessageBox.Show("Unable to send email: " & ex.Message)
