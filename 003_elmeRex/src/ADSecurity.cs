@@ -54,17 +54,31 @@ namespace elmeRex
          /****************************************************************/
          // Get account names                     
          /****************************************************************/
-         NTAccount pGroup = (NTAccount)sd.GetGroup(
-            typeof(SecurityIdentifier)).Translate(
-            typeof(NTAccount));
-         Console.WriteLine("Primary Group Account name:\t{0}",pGroup.Value);
- 
          // Translate throws an IdentityNotMappedException when the SID has no account name, for
-         // example an orphaned SID. A single such SID stops the whole listing.
-         NTAccount accountname = (NTAccount)(sd.GetOwner(
-            typeof(SecurityIdentifier))).Translate(
-            typeof(NTAccount));
-         Console.WriteLine("Owner Account name:\t\t{0}",accountname.Value);
+         // example an orphaned SID. Such a SID is shown as the SID, and the listing goes on.
+         try
+         {
+            NTAccount pGroup = (NTAccount)sd.GetGroup(
+               typeof(SecurityIdentifier)).Translate(
+               typeof(NTAccount));
+            Console.WriteLine("Primary Group Account name:\t{0}",pGroup.Value);
+         }
+         catch(IdentityNotMappedException)
+         {
+            Console.WriteLine("Primary Group Account name:\t{0}",primaryGroup);
+         }
+ 
+         try
+         {
+            NTAccount accountname = (NTAccount)(sd.GetOwner(
+               typeof(SecurityIdentifier))).Translate(
+               typeof(NTAccount));
+            Console.WriteLine("Owner Account name:\t\t{0}",accountname.Value);
+         }
+         catch(IdentityNotMappedException)
+         {
+            Console.WriteLine("Owner Account name:\t\t{0}",owner);
+         }
 
          /***************************************************************/
          // Get Properties                     
@@ -111,9 +125,16 @@ namespace elmeRex
                /***************************************************************/
                Console.WriteLine("ACE Type:\t\t{0}",acl.AccessControlType);                  
                // This throws IdentityNotMappedException for a SID that cannot be resolved, for
-               // example the SID of a deleted account, and that ends the loop early.
-               NTaccount = (NTAccount)acl.IdentityReference.Translate(typeof(NTAccount));
-               Console.WriteLine("Trustee:\t\t{0}",NTaccount.Value);
+               // example the SID of a deleted account; that trustee is shown as the SID.
+               try
+               {
+                  NTaccount = (NTAccount)acl.IdentityReference.Translate(typeof(NTAccount));
+                  Console.WriteLine("Trustee:\t\t{0}",NTaccount.Value);
+               }
+               catch(IdentityNotMappedException)
+               {
+                  Console.WriteLine("Trustee:\t\t{0}",acl.IdentityReference.Value);
+               }
 
                /***************************************************************/
                // Display Rights 
@@ -159,7 +180,7 @@ namespace elmeRex
                      
                   InheritanceFlags.ContainerInherit  
                        Inherited by child container objects*/
-               if(strInheritType != "None" | strInheritType != "Inherited by child container objects")
+               if(strInheritType != "None" & strInheritType != "Inherited by child container objects")
                {
                   Console.Write("PropogationFlag:\t");
                   // PropagationFlags is also a flags enum, so "NoPropagateInherit, InheritOnly"
@@ -235,10 +256,16 @@ namespace elmeRex
                // Read Auditors 
                /***************************************************************/
                Console.WriteLine("ACE Type:\t\t{0}",acl.AuditFlags);                  
-               // The same Translate failure on an unresolvable SID applies here as in the DACL
-               // branch.
-               NTaccount = (NTAccount)acl.IdentityReference.Translate(typeof(NTAccount));
-               Console.WriteLine("Trustee:\t\t{0}",NTaccount.Value);
+               // An unresolvable SID is shown as the SID here as in the DACL branch.
+               try
+               {
+                  NTaccount = (NTAccount)acl.IdentityReference.Translate(typeof(NTAccount));
+                  Console.WriteLine("Trustee:\t\t{0}",NTaccount.Value);
+               }
+               catch(IdentityNotMappedException)
+               {
+                  Console.WriteLine("Trustee:\t\t{0}",acl.IdentityReference.Value);
+               }
 
                /***************************************************************/
                // Get Rights 
@@ -269,7 +296,7 @@ namespace elmeRex
                   break;
                }  // end switch
 
-               if(strInheritType != "None" | strInheritType != "Inherited by child container objects")
+               if(strInheritType != "None" & strInheritType != "Inherited by child container objects")
                {
                   Console.Write("PropogationFlag:\t");
                    

@@ -55,6 +55,18 @@ namespace elmeRex.Tests
       }
 
       [Fact]
+      public void ReadAceShowsATrusteeWithNoAccountAsItsSidAndListsTheRest()
+      {
+         const string deleted = "S-1-5-21-1004336348-1177238915-682003330-1111";
+         run.Ldif = run.Ldif.Replace("D:(D;;WP;;;AN)", "D:(D;;WP;;;AN)(A;;RP;;;" + deleted + ")")
+            .Replace("S:(AU;SA;WP;;;WD)", "S:(AU;SA;WP;;;" + deleted + ")(AU;SA;WP;;;WD)");
+         string output = run.Run("readace", SampleRun.Jordan);
+
+         Assert.Equal(13, output.Split(new[] { "ACE Type:" }, StringSplitOptions.None).Length - 1);
+         Assert.Equal(2, output.Split(new[] { "Trustee:\t\t" + deleted + Environment.NewLine }, StringSplitOptions.None).Length - 1);
+      }
+
+      [Fact]
       public void WriteAclStoresTheNewOwnerGroupAndProtection()
       {
          Assert.Equal(new[] { "Set the Domain Users group as the primary group on the security descriptor",
@@ -67,8 +79,10 @@ namespace elmeRex.Tests
          // The inherited audit rule was copied in as an explicit one before inheritance was cut.
          Assert.EndsWith("S:P(AU;CISAFA;WDWO;;;WD)(AU;SA;WP;;;WD)", descriptor);
 
-         Assert.Throws<IdentityNotMappedException>(() => run.Run("readacl", SampleRun.Jordan));
-         Assert.Equal(new[] { "ACLs of DE", "Group SID: " + DomainUsers, "Owner SID: " + DomainUsers }, SampleRun.Lines(run.Output));
+         // Here no account name is found for the domain SID, so the names show the SID.
+         Assert.Equal(new[] { "ACLs of DE", "Group SID: " + DomainUsers, "Owner SID: " + DomainUsers,
+            "Primary Group Account name:\t" + DomainUsers, "Owner Account name:\t\t" + DomainUsers },
+            SampleRun.Lines(run.Run("readacl", SampleRun.Jordan)).Take(5));
       }
 
       [Fact]
