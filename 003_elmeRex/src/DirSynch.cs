@@ -62,6 +62,8 @@ namespace elmeRex
             DirectorySynchronizationOptions.ObjectSecurity;
 
          DirectorySearcher src = new DirectorySearcher(de);
+         // The same filter as the snapshot, so only changes to the OUs it found are reported.
+         src.Filter = "ou=tech*";
 
          src.DirectorySynchronization = dirsync;
 

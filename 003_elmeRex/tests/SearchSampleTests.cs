@@ -49,11 +49,15 @@ namespace elmeRex.Tests
             SampleRun.Lines(run.Run("dirsync", domain)));
          Assert.Equal("False", run.Run("dirsyncchanges", domain).Trim());
 
-         run.Ldif = run.Ldif.Replace("displayName: Emma Larsen", "displayName: Emma Berg\ndescription: moved");
+         // A change to a user in the OU is not a change to the OUs the snapshot found.
+         run.Ldif = run.Ldif.Replace("displayName: Emma Larsen", "displayName: Emma Berg");
+         Assert.Equal("False", run.Run("dirsyncchanges", domain).Trim());
+
+         run.Ldif = run.Ldif.Replace("ou: tech\n", "ou: tech\ndescription: moved\n");
          string output = run.Run("dirsyncchanges", domain);
 
-         Assert.Equal(new[] { "adsPath of created or changed object: LDAP://CN=Emma Larsen,OU=tech," + SampleRun.Domain,
-            "New or changed attributes", "displayname: Emma Berg", "description: moved", "----------", "True" },
+         Assert.Equal(new[] { "adsPath of created or changed object: LDAP://OU=tech," + SampleRun.Domain,
+            "New or changed attributes", "description: moved", "----------", "True" },
             SampleRun.Lines(output));
          // The cookie was not saved again, so the same change shows on the next run too.
          Assert.Equal(output, run.Run("dirsyncchanges", domain));
