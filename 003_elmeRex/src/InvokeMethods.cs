@@ -1,6 +1,7 @@
 using System;
 using System.DirectoryServices;
 using System.Reflection;
+using System.Configuration;
 using ActiveDs;
 using System.Runtime.InteropServices;
 
@@ -31,7 +32,8 @@ namespace elmeRex
          /**********************************************************/
          // Sample COM style invocation
 
-         de.Invoke("SetPassword", new object[] { "Pass1w0rd" });
+         // The new password is the NewPassword setting in elmeRex.exe.config.
+         de.Invoke("SetPassword", new object[] { ConfigurationManager.AppSettings["NewPassword"] });
          // After using Invoke, the change has not been made
          // in the directory; however, the local property cache 
          // has been updated. If there is a call to RefreshCache 
@@ -64,7 +66,7 @@ namespace elmeRex
 
          // Third option: This example also uses the PVC
          Console.WriteLine("(Using the PropertyValueCollection.Value property) The " + 
-            "displayName attribute is: {0}", de.Properties["displayName"].Value.ToString());
+            "displayName attribute is: {0}", Convert.ToString(de.Properties["displayName"].Value));
          // Implicit conversion of PropertyValueCollection.Value to a string
 
          Console.WriteLine("The displayName attribute is: {0}", 
@@ -127,36 +129,49 @@ namespace elmeRex
 
 
          // Using Invoke and reading multivalued attributes via the IADsUser::SeeAlso propert.
-         object invokeObj = ADUserType.InvokeMember("SeeAlso",BindingFlags.GetProperty,
-            null, adUser,null);
-         
-         // This call is not inside a try block. If SeeAlso is unset, invokeObj may be null and
-         // GetType throws out of the method.
-         Console.WriteLine("SeelAlso IM Type is: {0}", 
-            invokeObj.GetType().ToString());
-
-         string type1 = invokeObj.GetType().ToString(); 
-
-         switch(type1)
+         try
          {
-         case("System.String"):
-            Console.WriteLine("(Using InvokeMember and IADsUser) SeeAlso contains one value: {0}", 
-               invokeObj);
-            break;
+            object invokeObj = ADUserType.InvokeMember("SeeAlso",BindingFlags.GetProperty,
+               null, adUser,null);
+         
+            // As above, an unset SeeAlso can come back as null, and GetType then throws
+            // NullReferenceException, which the catch below handles.
+            Console.WriteLine("SeelAlso IM Type is: {0}", 
+               invokeObj.GetType().ToString());
 
-         case("System.Object[]"):
-            Console.WriteLine("(Using InvokeMember and IADsUser) SeeAlso contains multiple values: ");
+            string type1 = invokeObj.GetType().ToString(); 
 
-            Object[] valObjectArray = (Object[])(invokeObj);
-            foreach(Object val0bject in valObjectArray)
+            switch(type1)
             {
-               string s1 = (string)val0bject;
-               Console.WriteLine("\t{0}", s1);
-            }
-            break;
+            case("System.String"):
+               Console.WriteLine("(Using InvokeMember and IADsUser) SeeAlso contains one value: {0}", 
+                  invokeObj);
+               break;
 
-         default:
-            break;
+            case("System.Object[]"):
+               Console.WriteLine("(Using InvokeMember and IADsUser) SeeAlso contains multiple values: ");
+
+               Object[] valObjectArray = (Object[])(invokeObj);
+               foreach(Object val0bject in valObjectArray)
+               {
+                  string s1 = (string)val0bject;
+                  Console.WriteLine("\t{0}", s1);
+               }
+               break;
+
+            default:
+               break;
+            }
+         }
+         catch(NullReferenceException)
+         {
+            Console.WriteLine("It's likely that the AD attribute associated " + 
+               "with this ADSI property ({0}) is not set", 
+               strProp);
+         }
+         catch(Exception e)
+         {
+            Console.WriteLine(e);
          }
 
 

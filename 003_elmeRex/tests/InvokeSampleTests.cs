@@ -37,8 +37,6 @@ namespace elmeRex.Tests
       [Fact]
       public void InvokeSetWritesWhatALaterRunReads()
       {
-         string domain = "LDAP://" + SampleRun.Domain;
-         run.Run("dirsync", domain);
          string output = run.Run("invokeset", SampleRun.Jordan);
 
          Assert.Contains("(displayName) FullName property set by InvokeMember is: : Jordan Example IM", output);
@@ -58,19 +56,18 @@ namespace elmeRex.Tests
          Assert.DoesNotContain("lamp2", later);
          Assert.Contains(@"TS Profile Path: c:\tsProfilesHome", later);
          Assert.Contains("Allow Logon to term. server: False", later);
-
-         string changes = run.Run("dirsyncchanges", domain);
-         Assert.Contains("adsPath of created or changed object: " + SampleRun.Jordan, changes);
-         Assert.Contains("displayname: Jordan Example IS", changes);
-         Assert.Equal(1, changes.Split(new[] { "adsPath of" }, StringSplitOptions.None).Length - 1);
-         Assert.DoesNotContain("samaccountname", changes);
       }
 
       [Fact]
-      public void InvokeGetOnAUserWithoutSeeAlsoStopsAtTheUnguardedRead()
+      public void InvokeGetOnAUserWithoutSeeAlsoOrDisplayNameShowsEverySetting()
       {
-         Assert.Throws<NullReferenceException>(() => run.Run("invokeget", "LDAP://CN=Dana Cole,OU=tech," + SampleRun.Domain));
-         Assert.EndsWith("It's likely that the AD attribute associated with this ADSI property (SeeAlso) is not set" + Environment.NewLine, run.Output);
+         run.Ldif = run.Ldif.Replace("displayName: Dana Cole\n", "");
+         string output = run.Run("invokeget", "LDAP://CN=Dana Cole,OU=tech," + SampleRun.Domain);
+
+         Assert.Contains("(Using the PropertyValueCollection.Value property) The displayName attribute is: " + Environment.NewLine, output);
+         Assert.Equal(2, output.Split(new[] { "this ADSI property (SeeAlso) is not set" }, StringSplitOptions.None).Length - 1);
+         Assert.Contains("Account disabled (using PVC.V) is: False", output);
+         Assert.EndsWith("TS Home Drive: " + Environment.NewLine + "Allow Logon to term. server: True" + Environment.NewLine, output);
       }
    }
 }

@@ -84,9 +84,10 @@ namespace System.DirectoryServices
          set { Attribute("TerminalServicesHomeDrive").Value = value; }
       }
 
+      // Unset, logon is allowed, as for a user whose Terminal Services settings were never written.
       public int AllowLogon
       {
-         get { return (int)Attribute("AllowLogon").Value; }
+         get { return (int)(Attribute("AllowLogon").Value ?? 1); }
          set { Attribute("AllowLogon").Value = value; }
       }
 
