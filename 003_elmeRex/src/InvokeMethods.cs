@@ -106,9 +106,9 @@ namespace elmeRex
                Console.WriteLine("(Using InvokeGet and IADsUser) SeeAlso contains multiple values: ");
 
                Object[] valObjectArray = (Object[])(propObj);
-               foreach(Object val0bject in valObjectArray)
+               foreach(Object valObject in valObjectArray)
                {
-                  string s1 = (string)val0bject;
+                  string s1 = (string)valObject;
                   Console.WriteLine("\t{0}", s1);
                }
                break;
@@ -152,9 +152,9 @@ namespace elmeRex
                Console.WriteLine("(Using InvokeMember and IADsUser) SeeAlso contains multiple values: ");
 
                Object[] valObjectArray = (Object[])(invokeObj);
-               foreach(Object val0bject in valObjectArray)
+               foreach(Object valObject in valObjectArray)
                {
-                  string s1 = (string)val0bject;
+                  string s1 = (string)valObject;
                   Console.WriteLine("\t{0}", s1);
                }
                break;
@@ -310,14 +310,14 @@ namespace elmeRex
          /************************************************************/
 
          // option 1
-         object obj0 = de.NativeObject;
+         object adUser = de.NativeObject;
          // The FullName set through the native object writes to displayName, which is why the next
          // check reads displayName.
-         Type t0 = obj0.GetType();
+         Type ADUserType = adUser.GetType();
 
 
-         t0.InvokeMember("FullName",BindingFlags.SetProperty,
-            null,obj0,new object[] {"Jordan Example IM"});
+         ADUserType.InvokeMember("FullName",BindingFlags.SetProperty,
+            null,adUser,new object[] {"Jordan Example IM"});
 
          de.CommitChanges();
       
@@ -360,8 +360,8 @@ namespace elmeRex
                         "CN=office1,OU=furniture,DC=fabrikam,DC=com",
                         "CN=chair1,OU=furniture,DC=fabrikam,DC=com"};
 
-         t0.InvokeMember("SeeAlso",BindingFlags.SetProperty,
-            null,obj0,new object[] {snArray});
+         ADUserType.InvokeMember("SeeAlso",BindingFlags.SetProperty,
+            null,adUser,new object[] {snArray});
          de.CommitChanges();
          DisplayVals(de,"seeAlso", "SeeAlso property multiple values set by " + 
             "InvokeMember:", true);
@@ -415,11 +415,9 @@ namespace elmeRex
          // Disable, then enable account
          /*****************************************************/
          int userAccountControl = (int)de.Properties["userAccountControl"].Value;
-         // This bit is the same one as ADS_USER_FLAG.ADS_UF_ACCOUNTDISABLE. The OR sets it and
-         // leaves the other flags as they are.
-         int ADS_UF_ACCOUNTDISABLE = 0x0002;
+         // The OR sets the disable bit and leaves the other flags as they are.
          de.Properties["userAccountControl"].Value = 
-            userAccountControl | ADS_UF_ACCOUNTDISABLE;
+            userAccountControl | (int)ADS_USER_FLAG.ADS_UF_ACCOUNTDISABLE;
          de.CommitChanges();
          bool accountDisabled = ((int)de.Properties["userAccountControl"].Value & 
             (int)(ADS_USER_FLAG.ADS_UF_ACCOUNTDISABLE)) != 0;
