@@ -83,10 +83,9 @@ namespace elmeRex
                   Console.WriteLine("WhenCreated (GMT):\t{0}",
                      result.Properties["whencreated"][0]); 
 
-                  DateTime GMTDate = new DateTime();
                   // DateTime.Parse uses the current culture, so the date format of the machine
                   // affects the result.
-                  GMTDate = DateTime.Parse(
+                  DateTime GMTDate = DateTime.Parse(
                      result.Properties["whencreated"][0].ToString()); 
 
                   // The value is shifted by a fixed −5 hours with no daylight-saving rule, and
