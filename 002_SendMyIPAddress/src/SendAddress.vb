@@ -46,8 +46,8 @@ Public Class SendAddress
 
     Private Sub sendButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles sendButton.Click
         Try
-            Using message As New System.Net.Mail.SmtpClient(smtpTextBox.Text)
-                message.Send(fromTextBox.Text, toTextBox.Text, _
+            Using client As New System.Net.Mail.SmtpClient(smtpTextBox.Text)
+                client.Send(fromTextBox.Text, toTextBox.Text, _
                   "IP Address Information", _
                   "My IP address is: " & address & Environment.NewLine & _
                    messageTextBox.Text)
